@@ -7,7 +7,6 @@ Imports System.Text
 Module Controller
     Const ACK As Byte = &H6, NAK As Byte = &H15
     Private port As FileStream
-    Private line As New StringBuilder
 
     Sub Main(args As String())
         Dim input As New FileStream(args(0), FileMode.Open, FileAccess.Read, FileShare.ReadWrite, 1)
@@ -18,6 +17,7 @@ Module Controller
         Dim bootloader, loading As Boolean
         Dim kept As New Dictionary(Of Integer, Byte)
         Dim base As Integer
+        Dim line As New StringBuilder
 
         Do
             Dim b As Integer = input.ReadByte()
@@ -25,15 +25,17 @@ Module Controller
             If loading AndAlso b = &HD Then
                 If line.Length = 0 Then Continue Do
                 Dim r As Byte() = Record(line.ToString)
+                Dim text As String = line.ToString & " -> "
+                line.Clear()
                 If r Is Nothing Then
-                    Send("NAK", NAK, NAK)
+                    Send(text & "NAK", NAK, NAK)
                     loading = False
                 ElseIf r(3) = 1 Then
                     If kept.Keys.All(Function(a) a < flashSize) Then
                         versionLine = version & " (" & kept.Count & " byte, summa " & kept.Values.Sum(Function(v) CInt(v)) & ")"
-                        Send("ACK, flashad", ACK)
+                        Send(text & "ACK, flashad", ACK)
                     Else
-                        Send("NAK, utanför flash", NAK)
+                        Send(text & "NAK, utanför flash", NAK)
                     End If
                     loading = False
                     bootloader = False
@@ -45,7 +47,7 @@ Module Controller
                     ElseIf r(3) = 2 Or r(3) = 4 Then
                         base = (r(4) * 256 + r(5)) << If(r(3) = 2, 4, 16)
                     End If
-                    Send("ACK", ACK, ACK)
+                    Send(text & "ACK", ACK, ACK)
                 End If
             ElseIf loading Then
                 If b <> &HF6 Then line.Append(ChrW((b + &H14) And &HFF))
@@ -55,20 +57,17 @@ Module Controller
                 base = 0
             ElseIf b = AscW("R") Then
                 bootloader = True
-                line.Append("R")
-                Send("bootloader")
+                Send("R -> bootloader")
             ElseIf b = AscW("V") Then
-                line.Append("V")
-                Send(versionLine, Encoding.ASCII.GetBytes(versionLine & vbCrLf))
+                Send("V -> " & versionLine, Encoding.ASCII.GetBytes(versionLine & vbCrLf))
             End If
         Loop
     End Sub
 
-    Private Sub Send(answer As String, ParamArray bytes() As Byte)
+    Private Sub Send(text As String, ParamArray bytes() As Byte)
         port.Write(bytes, 0, bytes.Length)
         port.Flush()
-        Console.WriteLine(line.ToString & " -> " & answer)
-        line.Clear()
+        Console.WriteLine(text)
     End Sub
 
     ' The record's bytes, or Nothing when the line is no Intel HEX record or its checksum fails.
