@@ -44,8 +44,8 @@ Module Controller
                         For i = 0 To r(0) - 1
                             kept(base + r(1) * 256 + r(2) + i) = r(4 + i)
                         Next
-                    ElseIf r(3) = 2 Or r(3) = 4 Then
-                        base = (r(4) * 256 + r(5)) << If(r(3) = 2, 4, 16)
+                    ElseIf r(3) = 4 Then
+                        base = (r(4) * 256 + r(5)) << 16
                     End If
                     Send(text & "ACK", ACK, ACK)
                 End If
