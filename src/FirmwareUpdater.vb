@@ -42,7 +42,7 @@ Public Class FirmwareUpdater
         ReadFirmware = False
         If filename.FileName <> "" Then
             Try
-                Dim fo As New BinaryReader(File.Open(filename.FileName, System.IO.FileMode.Open))
+                Dim fo As New BinaryReader(File.Open(filename.FileName, System.IO.FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
                 Dim fileLen As Integer = CType(fo.BaseStream.Length, Integer)
                 Dim f(fileLen) As Byte
                 fo.Read(f, 0, fileLen)

@@ -84,7 +84,9 @@ Public Class FirmwareUpdaterTests
 
     <Fact>
     Public Sub OppnaVisarFilnamnetOchAktiverarProgrammera()
-        Oppna(Rad(0, 1, 2), Slut)
+        Using annatProgram As New FileStream(Path.Combine(Path.GetTempPath, "test.FW2"), FileMode.OpenOrCreate, FileAccess.Read, FileShare.ReadWrite)
+            Oppna(Rad(0, 1, 2), Slut)
+        End Using
         Assert.Equal("test.FW2", Formular.txtbFileStatus1.Text)
         Assert.True(Formular.btnUpdate.Enabled)
     End Sub
