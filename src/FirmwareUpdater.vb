@@ -32,17 +32,17 @@ Public Class FirmwareUpdater
     End Function
 
     Private Sub OpenToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OpenToolStripMenuItem.Click
-        Dim filename As New OpenFileDialog
+        Dim fileDialog As New OpenFileDialog
         Dim ReadFirmware As Boolean
         ' Läser in utbytesfirmware i bootloadermodul
 
-        filename.Filter = "Firmware|*.FW2"
-        filename.Title = "Välj firmware"
-        filename.ShowDialog()
+        fileDialog.Filter = "Firmware|*.FW2"
+        fileDialog.Title = "Välj firmware"
+        fileDialog.ShowDialog()
         ReadFirmware = False
-        If filename.FileName <> "" Then
+        If fileDialog.FileName <> "" Then
             Try
-                Dim fo As New BinaryReader(File.Open(filename.FileName, System.IO.FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+                Dim fo As New BinaryReader(File.Open(fileDialog.FileName, System.IO.FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
                 Dim fileLen As Integer = CType(fo.BaseStream.Length, Integer)
                 Dim f(fileLen) As Byte
                 fo.Read(f, 0, fileLen)
@@ -67,7 +67,7 @@ Public Class FirmwareUpdater
                 ReDim HEXbuffer(100000)
                 Array.Copy(memStream.ToArray, HEXbuffer, HEXlen)
                 memStream = Nothing
-                txtbFileStatus1.Text = filename.SafeFileName
+                txtbFileStatus1.Text = fileDialog.SafeFileName
             Catch ex As Exception
                 If ReadFirmware Then
                     MessageBox.Show(ex.Message & vbLf & vbLf & "Fel vid läsning av fil (#1100)", "")
@@ -83,7 +83,7 @@ Public Class FirmwareUpdater
 
     End Sub
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FirmwareUpdater_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Dim portnam As String
 
@@ -94,7 +94,7 @@ Public Class FirmwareUpdater
 
     End Sub
 
-    Private Sub AnslutToolStripMenuItem_DropDownItemClicked1(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles AnslutToolStripMenuItem.DropDownItemClicked
+    Private Sub AnslutToolStripMenuItem_DropDownItemClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles AnslutToolStripMenuItem.DropDownItemClicked
         Dim isOpen As Boolean
         isOpen = False
         Try
@@ -173,7 +173,7 @@ Public Class FirmwareUpdater
         Dim HEXString As String
         Dim r As Byte
         Dim checkVersion As Boolean
-        Dim HEXstring2() As String
+        Dim HEXrows() As String
         Dim Hexstringbytes(2000) As Byte
 
         checkVersion = False
@@ -200,15 +200,15 @@ Public Class FirmwareUpdater
             ' Overföring HEX-fil
             HEXString = ASCIIBytesToString(HEXbuffer)
 
-            HEXstring2 = HEXString.Split(Chr(13))
-            HEXlen = HEXstring2.Length - 2
+            HEXrows = HEXString.Split(Chr(13))
+            HEXlen = HEXrows.Length - 2
             pb1.Minimum = 0
             pb1.Maximum = HEXlen
             pb1.Value = 0
             pb1.Visible = True
 
             For i = 0 To HEXlen
-                HEXString = HEXstring2(i)
+                HEXString = HEXrows(i)
                 pb1.Value = i
                 Me.Update()
 
