@@ -118,7 +118,7 @@ Public Class FirmwareUpdater
             txtbFirmwareVer.Text = SerialPort1.ReadLine
             AnslutToolStripMenuItem.Enabled = False
             OpenToolStripMenuItem.Enabled = True
-            txtbStatus1.Text = SerialPort1.PortName.ToString
+            txtbStatus1.Text = SerialPort1.PortName
             isOpen = True
         Catch ex As Exception
             SerialPort1.Close()
@@ -147,7 +147,7 @@ Public Class FirmwareUpdater
             txtbFirmwareVer.Text = SerialPort1.ReadLine
             AnslutToolStripMenuItem.Enabled = False
             OpenToolStripMenuItem.Enabled = True
-            txtbStatus1.Text = SerialPort1.PortName.ToString
+            txtbStatus1.Text = SerialPort1.PortName
             isOpen = True
         Catch ex As Exception
             SerialPort1.Close()
@@ -225,7 +225,7 @@ Public Class FirmwareUpdater
                 r = 0
                 While SerialPort1.BytesToRead > 0
                     r = SerialPort1.ReadChar
-                    CheckSumCounter = CheckSumCounter + Convert.ToInt16(Hex(r), 16)
+                    CheckSumCounter = CheckSumCounter + r
                 End While
                 If i < HEXlen Then
                     If CheckSumCounter = &H54 Or CheckSumCounter = &HC Then
@@ -236,7 +236,7 @@ Public Class FirmwareUpdater
 
 
                 Else
-                    If CheckSumCounter = &H69 Or CheckSumCounter = &H6 Then
+                    If CheckSumCounter = &H69 Or CheckSumCounter = ACKNOWLEDGE_OK Then
                     Else
                         MessageBox.Show("Flashmemory error." & vbLf & "Återanslut USB-kabel och försök igen!", "")
                         CheckSum = False
